@@ -33,6 +33,7 @@ Public Class OBJSimpleForm
 
 	Public Sub New()
 		m_ResMan = New Resources.ResourceManager("BelmeRia.strings", Me.GetType().Assembly)
+		m_netcomclass = New FormPropertyClass()
 	End Sub
 
 
