@@ -74,7 +74,6 @@ Public Class OBJSimpleForm
 				element.Item("validation") = "0"
 			Case DatepickerType
 				element.Item("type") = DatepickerType
-				element.Item("variableName") = m_ResMan.GetString("RES_FFIELDNAME_DATE")
 				element.Item("caption") = m_ResMan.GetString("RES_FFIELDNAME_DATE")
 				element.Item("defaultValue") = Now.Day.ToString() & "/" & Now.Month.ToString & "/" & Now.Year.ToString()
 				element.Item("validation") = "0"
@@ -129,7 +128,6 @@ Public Class OBJSimpleForm
 				element.Item("caption") = m_ResMan.GetString("RES_SEPARATOR")
 			Case FileUploadType
 				element.Item("type") = FileUploadType
-				element.Item("variableName") = m_ResMan.GetString("RES_FFIELDNAME_FILE_UPLOAD")
 				element.Item("caption") = m_ResMan.GetString("RES_FFIELDNAME_FILE_UPLOAD")
 				element.Item("validation") = "0"
 		End Select
