@@ -101,12 +101,12 @@ Namespace KernelManageObject
 			ApplyPropertyBagToObject(bag)
 		End Sub
 
-		' Adds each of the given CSS properties to the object's rule.
+		' Adds each of the given CSS properties to the object's rule, before its closing brace.
 		Public Function updateStrCSSObj(ByVal strCSSObj As String, ByVal properties As Dictionary(Of String, String), ByVal frame As Object) As String
-			For Each pair As KeyValuePair(Of String, String) In properties
-				strCSSObj = strCSSObj & pair.Key & ":" & pair.Value & ";"
-			Next
-			Return strCSSObj
+			Dim declarations As String = String.Concat(properties.Select(Function(pair) pair.Key & ":" & pair.Value & ";"))
+			Dim closing As Integer = strCSSObj.LastIndexOf("}"c)
+			If closing < 0 Then Return strCSSObj & declarations
+			Return strCSSObj.Insert(closing, declarations)
 		End Function
 
 		Public Function BuildCSSString(ByVal rgbString As String) As String
