@@ -267,7 +267,7 @@ Public Class OBJSimpleForm
 		Else
 			fio.LoadStringW(substring)
 			While Not substring = "#end#"
-				substring.Replace("\n", "")
+				substring = substring.Replace(vbLf, "")
 				value = value & substring
 				fio.LoadStringW(substring)
 			End While
@@ -496,7 +496,7 @@ Public Class OBJSimpleForm
 							"<input class='btn " & className.Trim & "' type='submit' data-theme='" & ObjectName & "' value='" & EscapeHtml(element("caption").ToString) & "' onclick=" & Chr(34) & "if(is.ns) " & ObjectName & "_form=document.getElementById('" & ObjectName & "_form'); " & ObjectName & "_form.FSubmit();" & Chr(34) & "/>" &
 							"</div>"
 				Case SeparatorType
-					strHTML = strHTML & "<td colspan='2'><hr />"
+					strHTML = strHTML & "<div><hr /></div>"
 
 				Case FileUploadType
 					className = className & " " & "form-element"
@@ -603,6 +603,7 @@ Public Class OBJSimpleForm
 		Dim dict As New Dictionary(Of String, String)
 		strCSSObj = updateStrCSSObj(strCSSObj, dict, Nothing)
 		fio.WriteString(strCSSObj & BuildCSSString(""))
+		Return True
 	End Function
 
 	Public Overrides Function ExportHTMLLayoutObjectPre(ByVal fio As KernFileIO.KernFileIO, ByVal strFrameStart As String, ByVal strFrameEnd As String, ByVal alt As String, ByVal userid As String, ByRef tab As Integer) As Boolean
@@ -623,7 +624,7 @@ Public Class OBJSimpleForm
 			element = m_content("elements")(i)
 			labelname = ObjectName & "_Label_" & (i).ToString
 
-			If element("type").ToString = SubmitType Or element("type").ToString = RadiobuttonType Or element("type").ToString = CheckboxType Or element("type").ToString = SeparatorType Then
+			If element("type").ToString = SubmitType Or element("type").ToString = RadiobuttonType Or element("type").ToString = CheckboxType Or element("type").ToString = SeparatorType Or element("type").ToString = SliderType Or element("type").ToString = SwitchType Then
 				Continue For ' if these elements are selected ignore them.
 			End If
 
@@ -638,16 +639,13 @@ Public Class OBJSimpleForm
 				Select Case valid
 					Case "0"
 					Case "1"
-						val_zip = "true"
 					Case "2"
-						val_date = "true"
 					Case "3"
 					Case "4"
-						val_email = "true"
 					Case "5"
-						val_phone = "true"
+						val_email = "true"
 					Case "6"
-						val_date = "true"
+						val_phone = "true"
 				End Select
 
 				fio.WriteString("LMObjects[objindex++] = LMInputSimpleField('" & labelname & "','" & formname & "',1,1,0,null,0,null," & val_date & "," & val_email & "," & val_phone & "," & val_zip & ");")
@@ -748,7 +746,7 @@ Public Class OBJSimpleForm
 	End Sub
 
 	Private Function EscapeHtml(ByVal str As String) As String
-		Return str.Replace("""", "&quot;").Replace("'", "&#39;")
+		Return str.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;").Replace("""", "&quot;").Replace("'", "&#39;")
 	End Function
 
 	Public Overrides Sub SetTabActions(ByVal tab As Object)

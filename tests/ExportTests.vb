@@ -84,7 +84,8 @@ Public Class ExportTests
 	<Fact>
 	Public Sub ScriptsStartOneFieldEachTheSettingsAndValidation()
 		Dim form As OBJSimpleForm = NewForm("text", "radiobutton", "checkbox", "separator", "submit", "selectbox", "datepicker")
-		form.m_content("elements")(4)("validation") = "4"
+		form.m_content("elements")(0)("validation") = "1"
+		form.m_content("elements")(4)("validation") = "5"
 		form.m_content("config")("to") = "a@b.example"
 		Dim scripts As String = Export(
 			Sub(fio)
@@ -99,6 +100,7 @@ Public Class ExportTests
 		Assert.Equal({"var Form1_formv4=""""", "var Form1_formv5=""""", "FormBindSubmitReset('Form1_form');"}, lines.Skip(3).Take(3))
 		Dim fields As String() = lines.Where(Function(l) l.Contains("LMInputSimpleField")).ToArray()
 		Assert.Equal(New Integer() {0, 1, 2, 4, 9, 10}, fields.Select(Function(l) CInt(l.Split("'"c)(1).Substring("Form1_Label_".Length))))
+		Assert.EndsWith(",false,false,false,false);", fields(0))
 		Assert.EndsWith(",false,true,false,false);", fields(3))
 		Assert.Contains("jQuery18(""#Form1"").validationEngine({autoPositionUpdate:true,autoHidePrompt:true});", lines)
 		Assert.Contains("$('#Form1 .datepicker').datepicker($.datepicker.regional[ $('html').attr('lang') ]);", lines)
