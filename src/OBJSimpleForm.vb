@@ -54,7 +54,7 @@ Public Class OBJSimpleForm
 		m_content("config").Item("action") = ""
 		m_content("config").Item("from") = "dataform@formmail.example"
 		m_content.Item("elements") = New JsonData
-		m_content("elements").InitArray()
+		m_content("elements").SetJsonType(JsonType.Array)
 
 		SetSerialAndActivation()
 		InitializeElements("contactform")
@@ -82,7 +82,7 @@ Public Class OBJSimpleForm
 				element.Item("caption") = result
 				element.Item("defaultValue") = ""
 				element.Item("choices") = New JsonData
-				element.Item("choices").InitArray()
+				element.Item("choices").SetJsonType(JsonType.Array)
 				element("choices").Add("Option 1")
 				element("choices").Add("Option 2")
 				element("choices").Add("Option 3")
@@ -92,7 +92,7 @@ Public Class OBJSimpleForm
 				element.Item("caption") = result
 				element.Item("defaultValue") = ""
 				element.Item("choices") = New JsonData
-				element.Item("choices").InitArray()
+				element.Item("choices").SetJsonType(JsonType.Array)
 				element("choices").Add("Option 1")
 				element("choices").Add("Option 2")
 				element("choices").Add("Option 3")
@@ -101,9 +101,9 @@ Public Class OBJSimpleForm
 				element.Item("type") = CheckboxType
 				element.Item("caption") = result
 				element.Item("defaultValue") = New JsonData()
-				element.Item("defaultValue").InitArray()
+				element.Item("defaultValue").SetJsonType(JsonType.Array)
 				element.Item("choices") = New JsonData
-				element.Item("choices").InitArray()
+				element.Item("choices").SetJsonType(JsonType.Array)
 				element("choices").Add("Option 1")
 				element("choices").Add("Option 2")
 				element("choices").Add("Option 3")

@@ -50,7 +50,7 @@ Public Class ExportTests
 		Assert.Contains("<form jscode='send(&quot;x&quot;)' technology='js'", Html(form))
 
 		form.RemoveAllElements()
-		form.m_content("elements").InitArray()
+		form.m_content("elements").SetJsonType(JsonType.Array)
 		Assert.Equal("<p>Your form will appear here after you have added some elements to it.</p>" & vbLf, Html(form))
 	End Sub
 
