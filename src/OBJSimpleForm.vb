@@ -140,14 +140,14 @@ Public Class OBJSimpleForm
 
 	Public Function GetNewVariableNameFor(ByVal fieldtype As String) As String
 
-		fieldtype = (fieldtype.First.ToString.ToUpper & fieldtype.Substring(1))
-		Dim bEndCycle As Boolean = True
+		fieldtype = fieldtype.First.ToString.ToUpper & fieldtype.Substring(1)
+		Dim bContinueCycle As Boolean = True
 		Dim count As Integer = 1
 		Dim newVariableName As String = Nothing
-		While bEndCycle
+		While bContinueCycle
 			newVariableName = fieldtype & count.ToString()
-			If Not ContainsVariableName(newVariableName) = True Then
-				bEndCycle = False
+			If Not ContainsVariableName(newVariableName) Then
+				bContinueCycle = False
 			End If
 			count = count + 1
 		End While
@@ -240,7 +240,7 @@ Public Class OBJSimpleForm
 		Dim substring As String = ""
 		Dim WBUFFSIZE As Integer = 4095
 
-		If Not value.Count <> WBUFFSIZE Then
+		If value.Count = WBUFFSIZE Then
 			fio.WriteString(value)
 			Exit Sub
 		Else
@@ -278,8 +278,7 @@ Public Class OBJSimpleForm
 	Public Overrides Function Load(ByVal fio As KernFileIO.KernFileIO) As Boolean
 		Try
 
-			Dim content As String = ""
-			content = ReadString(fio)
+			Dim content As String = ReadString(fio)
 			m_content = JsonMapper.ToObject(content)
 
 			Try
@@ -622,7 +621,7 @@ Public Class OBJSimpleForm
 		Dim labelname As String
 		For i As Integer = 0 To m_content("elements").Count - 1
 			element = m_content("elements")(i)
-			labelname = ObjectName & "_Label_" & (i).ToString
+			labelname = ObjectName & "_Label_" & i.ToString
 
 			If element("type").ToString = SubmitType Or element("type").ToString = RadiobuttonType Or element("type").ToString = CheckboxType Or element("type").ToString = SeparatorType Or element("type").ToString = SliderType Or element("type").ToString = SwitchType Then
 				Continue For ' if these elements are selected ignore them.
@@ -714,8 +713,8 @@ Public Class OBJSimpleForm
 	End Sub
 
 	Public Overrides Sub CopyFrom(ByVal obj As KernelManageObject.CLMManageObject)
-		Dim cmd As OBJSimpleForm = CType(obj, OBJSimpleForm)
-		Dim source As String = JsonMapper.ToJson(cmd.m_content)
+		Dim sourceForm As OBJSimpleForm = CType(obj, OBJSimpleForm)
+		Dim source As String = JsonMapper.ToJson(sourceForm.m_content)
 		m_content = JsonMapper.ToObject(source)
 	End Sub
 
